@@ -8,6 +8,18 @@ Imports System.ComponentModel
 Imports System.Text
 Imports System.Security.Permissions
 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.bold.gif", "image/gif")> 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.italic.gif", "image/gif")> 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.under.gif", "image/gif")> 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.left.gif", "image/gif")> 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.justifyfull.gif", "image/gif")> 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.right.gif", "image/gif")> 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.face1.gif", "image/gif")> 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.face2.gif", "image/gif")> 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.face3.gif", "image/gif")> 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.face4.gif", "image/gif")> 
+<Assembly: WebResource("Cydero.Web.RichTextEditor.face5.gif", "image/gif")> 
+
 ''' <summary>
 ''' Composite control that draws an outer 100% wide table holding a panel, and inside it a
 ''' 3-column table of 4 rows: top frame, toolbar, editing cell and bottom frame. The style
@@ -24,6 +36,7 @@ Imports System.Security.Permissions
 Public Class RichTextBox
     Inherits CompositeControl
     Implements System.Web.UI.INamingContainer
+    Implements System.Web.UI.IPostBackDataHandler
 
 
 #Region " Fields "
@@ -48,6 +61,18 @@ Public Class RichTextBox
 #End Region
 
 #Region " Properties "
+    ''' <summary>
+    ''' The editor's HTML, kept in view state. The frame starts with it, and a postback that
+    ''' changes it raises TextChanged.
+    ''' </summary>
+    Public Property Text() As String
+        Get
+            Return If(CStr(ViewState("Text")), "")
+        End Get
+        Set(ByVal Value As String)
+            ViewState("Text") = Value
+        End Set
+    End Property
     ''' <summary>
     ''' Overridden only to add attributes: the value still passes straight to the base class and
     ''' can be set from markup or code.
@@ -546,8 +571,12 @@ Public Class RichTextBox
     ''' </summary>
     Protected Sub WriteScriptToPage()
         If Not Page.ClientScript.IsClientScriptBlockRegistered("__writeScript") Then
-            Dim tempHTML As String = generateTextAreaScript("sender")
+            Dim tempHTML As String = generateTextAreaScript(Me.ClientID)
             Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "__writeScript", tempHTML, True)
+        End If
+
+        If Not Page.ClientScript.IsStartupScriptRegistered("__writeScript") Then
+            Page.ClientScript.RegisterStartupScript(Me.GetType, "__writeScript", "__writeScript();", True)
         End If
 
         If Not Page.ClientScript.IsClientScriptBlockRegistered("setImage") Then
@@ -570,6 +599,21 @@ Public Class RichTextBox
             Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "setUnder", tempHTML, True)
         End If
 
+        If Not Page.ClientScript.IsClientScriptBlockRegistered("setLeft") Then
+            Dim tempHTML As String = generateLeftScript()
+            Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "setLeft", tempHTML, True)
+        End If
+
+        If Not Page.ClientScript.IsClientScriptBlockRegistered("justifyFull") Then
+            Dim tempHTML As String = generateJustifyScript()
+            Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "justifyFull", tempHTML, True)
+        End If
+
+        If Not Page.ClientScript.IsClientScriptBlockRegistered("setRight") Then
+            Dim tempHTML As String = generateRightScript()
+            Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "setRight", tempHTML, True)
+        End If
+
     End Sub
 
     Protected Function generateTextAreaScript(ByVal senderName As String) As String
@@ -583,7 +627,7 @@ Public Class RichTextBox
             ' Every generated function addresses the editor frame by the fixed id 'frameId'.
             ' That id and name must stay identical in the markup and in all of the scripts.
             .AppendLine("var newHTML =""<iframe scrolling='no' frameborder='no' src='#' id='frameId' name='frameId' width='100%' height='100%'></iframe><br/>""")
-            .AppendLine("document.getElementById('RichTextBox1_framecell').innerHTML = newHTML")
+            .AppendLine("document.getElementById('" & senderName & "_framecell').innerHTML = newHTML")
             ' A user agent containing 'gecko' takes the DOM path (getElementById,
             ' contentWindow, contentDocument). Any other takes the frames collection. User
             ' agents that say "like Gecko" also take the first path.
@@ -591,9 +635,9 @@ Public Class RichTextBox
             .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
             .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
             .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
-            ' Opening, writing and closing gives the frame an empty document of its own, so
-            ' designMode is then set on that document.
-            .AppendLine("iDoc.open(); iDoc.write(); iDoc.close();")
+            ' Opening, writing and closing gives the frame a document of its own holding the
+            ' Text from the hidden field, so designMode is then set on that document.
+            .AppendLine("iDoc.open(); iDoc.write(document.getElementById('" & senderName & "_text').value); iDoc.close();")
             .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
             .AppendLine("else iDoc.designMode = (isGecko) ? 'on' : 'On';")
             .AppendLine("iWin.focus();")
@@ -697,6 +741,69 @@ Public Class RichTextBox
         Return sb.ToString()
     End Function
 
+    Protected Function generateLeftScript() As String
+        Dim sb As New StringBuilder()
+
+        With sb
+
+            .AppendLine("function setLeft() {")
+            .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
+            .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
+            .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
+            .AppendLine("else iDoc.designMode = (isGecko) ? 'on' : 'On';")
+            .AppendLine("iWin.focus();")
+            .AppendLine("iWin.document.execCommand('justifyleft', null, '');")
+            .AppendLine("}")
+
+        End With
+
+        Return sb.ToString()
+    End Function
+
+    Protected Function generateJustifyScript() As String
+        Dim sb As New StringBuilder()
+
+        With sb
+
+            .AppendLine("function justifyFull() {")
+            .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
+            .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
+            .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
+            .AppendLine("else iDoc.designMode = (isGecko) ? 'on' : 'On';")
+            .AppendLine("iWin.focus();")
+            .AppendLine("iWin.document.execCommand('justifyfull', null, '');")
+            .AppendLine("}")
+
+        End With
+
+        Return sb.ToString()
+    End Function
+
+    Protected Function generateRightScript() As String
+        Dim sb As New StringBuilder()
+
+        With sb
+
+            .AppendLine("function setRight() {")
+            .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
+            .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
+            .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
+            .AppendLine("else iDoc.designMode = (isGecko) ? 'on' : 'On';")
+            .AppendLine("iWin.focus();")
+            .AppendLine("iWin.document.execCommand('justifyright', null, '');")
+            .AppendLine("}")
+
+        End With
+
+        Return sb.ToString()
+    End Function
+
     Protected Overrides Sub CreateChildControls()
         ' Clearing first keeps a repeated build from adding a second table.
         Me.Controls.Clear()
@@ -708,6 +815,35 @@ Public Class RichTextBox
         ' The children are rebuilt with fixed values each request, so any view state saved for
         ' them is discarded rather than applied to the new tree.
         Me.ClearChildViewState()
+    End Sub
+
+    ''' <summary>
+    ''' Registers the hidden field that carries Text to the frame and, on submit, the frame's
+    ''' HTML back, and asks the page to call LoadPostData on the next postback.
+    ''' </summary>
+    Protected Overrides Sub OnPreRender(ByVal e As System.EventArgs)
+        MyBase.OnPreRender(e)
+        With Page
+            .RegisterRequiresPostBack(Me)
+            .ClientScript.RegisterHiddenField(Me.ClientID & "_text", Me.Text)
+            .ClientScript.RegisterOnSubmitStatement(Me.GetType, "__saveText", _
+                "document.getElementById('" & Me.ClientID & "_text').value = document.getElementById('frameId').contentWindow.document.body.innerHTML;")
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Stores the posted HTML where it differs from Text, and then asks for TextChanged.
+    ''' </summary>
+    Public Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As System.Collections.Specialized.NameValueCollection) As Boolean _
+        Implements System.Web.UI.IPostBackDataHandler.LoadPostData
+        Dim postedHTML As String = postCollection(Me.ClientID & "_text")
+        If postedHTML = Me.Text Then Return False
+        Me.Text = postedHTML
+        Return True
+    End Function
+
+    Public Sub RaisePostDataChangedEvent() Implements System.Web.UI.IPostBackDataHandler.RaisePostDataChangedEvent
+        RaiseEvent TextChanged(Me, System.EventArgs.Empty)
     End Sub
 #End Region
 
