@@ -567,7 +567,8 @@ Public Class RichTextBox
     ''' <summary>
     ''' Registers one function per key and wraps each in script tags. Several instances on one
     ''' page still emit each block once, because the script manager ignores a repeat
-    ''' registration with the same type and key.
+    ''' registration with the same type and key. A start-up script calls __writeScript once the
+    ''' form has loaded, so the frame appears with no help from the page.
     ''' </summary>
     Protected Sub WriteScriptToPage()
         If Not Page.ClientScript.IsClientScriptBlockRegistered("__writeScript") Then
