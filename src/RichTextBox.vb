@@ -307,8 +307,9 @@ Public Class RichTextBox
             ' GetWebResourceUrl looks in the assembly of the runtime type. A subclass in
             ' another assembly would need the same embedded resource name declared there.
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btnBoldSrc)
-            ' Must match a function name emitted by WriteScriptToPage.
-            .Attributes.Add("onclick", "setBold()")
+            ' Must match a function name emitted by WriteScriptToPage. The argument is this
+            ' control's frame id, so each instance's buttons act on its own frame.
+            .Attributes.Add("onclick", "setBold('" & Me.ClientID & "_frame')")
             ' The cursor value is placed inside single quotes in the handler, so it must not
             ' contain a quote itself.
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
@@ -327,7 +328,7 @@ Public Class RichTextBox
             .Width = Unit.Pixel(_FormatOneButtonWidth)
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btniSrc)
-            .Attributes.Add("onclick", "setItal()")
+            .Attributes.Add("onclick", "setItal('" & Me.ClientID & "_frame')")
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
@@ -341,7 +342,7 @@ Public Class RichTextBox
             .Width = Unit.Pixel(_FormatOneButtonWidth)
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btnUnderlineSrc)
-            .Attributes.Add("onclick", "setUnder()")
+            .Attributes.Add("onclick", "setUnder('" & Me.ClientID & "_frame')")
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
@@ -358,7 +359,7 @@ Public Class RichTextBox
             .Width = Unit.Pixel(_FormatOneButtonWidth)
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btnLeftSrc)
-            .Attributes.Add("onclick", "setLeft()")
+            .Attributes.Add("onclick", "setLeft('" & Me.ClientID & "_frame')")
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
@@ -374,7 +375,7 @@ Public Class RichTextBox
             .Width = Unit.Pixel(_FormatOneButtonWidth)
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btnJustifySrc)
-            .Attributes.Add("onclick", "justifyFull()")
+            .Attributes.Add("onclick", "justifyFull('" & Me.ClientID & "_frame')")
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
@@ -390,7 +391,7 @@ Public Class RichTextBox
             .Width = Unit.Pixel(_FormatOneButtonWidth)
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btnRightSrc)
-            .Attributes.Add("onclick", "setRight()")
+            .Attributes.Add("onclick", "setRight('" & Me.ClientID & "_frame')")
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
@@ -407,7 +408,7 @@ Public Class RichTextBox
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btnSmile1Src)
             ' Passes the clicked image's own URL, so each smiley inserts itself.
-            .Attributes.Add("onclick", "setImage(this.src)")
+            .Attributes.Add("onclick", "setImage('" & Me.ClientID & "_frame', this.src)")
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
@@ -423,7 +424,7 @@ Public Class RichTextBox
             .Width = Unit.Pixel(_FormatOneButtonWidth)
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btnSmile2Src)
-            .Attributes.Add("onclick", "setImage(this.src)")
+            .Attributes.Add("onclick", "setImage('" & Me.ClientID & "_frame', this.src)")
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
@@ -438,7 +439,7 @@ Public Class RichTextBox
             .Width = Unit.Pixel(_FormatOneButtonWidth)
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btnSmile3Src)
-            .Attributes.Add("onclick", "setImage(this.src)")
+            .Attributes.Add("onclick", "setImage('" & Me.ClientID & "_frame', this.src)")
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
@@ -453,7 +454,7 @@ Public Class RichTextBox
             .Width = Unit.Pixel(_FormatOneButtonWidth)
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btnSmile4Src)
-            .Attributes.Add("onclick", "setImage(this.src)")
+            .Attributes.Add("onclick", "setImage('" & Me.ClientID & "_frame', this.src)")
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
@@ -468,7 +469,7 @@ Public Class RichTextBox
             .Width = Unit.Pixel(_FormatOneButtonWidth)
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .ImageUrl = Page.ClientScript.GetWebResourceUrl(Me.GetType, btnSmile5Src)
-            .Attributes.Add("onclick", "setImage(this.src)")
+            .Attributes.Add("onclick", "setImage('" & Me.ClientID & "_frame', this.src)")
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
@@ -567,17 +568,18 @@ Public Class RichTextBox
     ''' <summary>
     ''' Registers one function per key and wraps each in script tags. Several instances on one
     ''' page still emit each block once, because the script manager ignores a repeat
-    ''' registration with the same type and key. A start-up script calls __writeScript once the
-    ''' form has loaded, so the frame appears with no help from the page.
+    ''' registration with the same type and key. Each instance registers a start-up script that
+    ''' calls __writeScript with its client ID once the form has loaded, so its frame appears
+    ''' with no help from the page.
     ''' </summary>
     Protected Sub WriteScriptToPage()
         If Not Page.ClientScript.IsClientScriptBlockRegistered("__writeScript") Then
-            Dim tempHTML As String = generateTextAreaScript(Me.ClientID)
+            Dim tempHTML As String = generateTextAreaScript("sender")
             Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "__writeScript", tempHTML, True)
         End If
 
-        If Not Page.ClientScript.IsStartupScriptRegistered("__writeScript") Then
-            Page.ClientScript.RegisterStartupScript(Me.GetType, "__writeScript", "__writeScript();", True)
+        If Not Page.ClientScript.IsStartupScriptRegistered("__writeScript" & Me.ClientID) Then
+            Page.ClientScript.RegisterStartupScript(Me.GetType, "__writeScript" & Me.ClientID, "__writeScript('" & Me.ClientID & "');", True)
         End If
 
         If Not Page.ClientScript.IsClientScriptBlockRegistered("setImage") Then
@@ -624,21 +626,23 @@ Public Class RichTextBox
 
             ' Creates the editor frame inside the edit cell and switches it into design mode.
             ' An alert is shown where the browser has no designMode.
-            .AppendLine("function __writeScript() {")
-            ' Every generated function addresses the editor frame by the fixed id 'frameId'.
-            ' That id and name must stay identical in the markup and in all of the scripts.
-            .AppendLine("var newHTML =""<iframe scrolling='no' frameborder='no' src='#' id='frameId' name='frameId' width='100%' height='100%'></iframe><br/>""")
-            .AppendLine("document.getElementById('" & senderName & "_framecell').innerHTML = newHTML")
+            .AppendLine("function __writeScript(" & senderName & ") {")
+            ' Every generated function addresses the editor frame by the frameId it is given:
+            ' the control's client ID followed by "_frame". That id and name must stay
+            ' identical in the markup and in all of the scripts.
+            .AppendLine("var frameId = " & senderName & " + '_frame';")
+            .AppendLine("var newHTML =""<iframe scrolling='no' frameborder='no' src='#' id='"" + frameId + ""' name='"" + frameId + ""' width='100%' height='100%'></iframe><br/>""")
+            .AppendLine("document.getElementById(" & senderName & " + '_framecell').innerHTML = newHTML")
             ' A user agent containing 'gecko' takes the DOM path (getElementById,
             ' contentWindow, contentDocument). Any other takes the frames collection. User
             ' agents that say "like Gecko" also take the first path.
             .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
-            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById(frameId) : frames[frameId];")
             .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
             .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
             ' Opening, writing and closing gives the frame a document of its own holding the
             ' Text from the hidden field, so designMode is then set on that document.
-            .AppendLine("iDoc.open(); iDoc.write(document.getElementById('" & senderName & "_text').value); iDoc.close();")
+            .AppendLine("iDoc.open(); iDoc.write(document.getElementById(" & senderName & " + '_text').value); iDoc.close();")
             .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
             .AppendLine("else iDoc.designMode = (isGecko) ? 'on' : 'On';")
             .AppendLine("iWin.focus();")
@@ -656,9 +660,9 @@ Public Class RichTextBox
         With sb
 
 
-            .AppendLine("function setImage(url){")
+            .AppendLine("function setImage(frameId, url){")
             .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
-            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById(frameId) : frames[frameId];")
             .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
             .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
             ' Each command turns design mode back on and focuses the frame before execCommand.
@@ -683,9 +687,9 @@ Public Class RichTextBox
 
         With sb
 
-            .AppendLine("function setBold() {")
+            .AppendLine("function setBold(frameId) {")
             .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
-            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById(frameId) : frames[frameId];")
             .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
             .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
             .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
@@ -705,9 +709,9 @@ Public Class RichTextBox
 
         With sb
 
-            .AppendLine("function setItal() {")
+            .AppendLine("function setItal(frameId) {")
             .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
-            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById(frameId) : frames[frameId];")
             .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
             .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
             .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
@@ -726,9 +730,9 @@ Public Class RichTextBox
 
         With sb
 
-            .AppendLine("function setUnder() {")
+            .AppendLine("function setUnder(frameId) {")
             .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
-            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById(frameId) : frames[frameId];")
             .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
             .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
             .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
@@ -747,9 +751,9 @@ Public Class RichTextBox
 
         With sb
 
-            .AppendLine("function setLeft() {")
+            .AppendLine("function setLeft(frameId) {")
             .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
-            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById(frameId) : frames[frameId];")
             .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
             .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
             .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
@@ -768,9 +772,9 @@ Public Class RichTextBox
 
         With sb
 
-            .AppendLine("function justifyFull() {")
+            .AppendLine("function justifyFull(frameId) {")
             .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
-            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById(frameId) : frames[frameId];")
             .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
             .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
             .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
@@ -789,9 +793,9 @@ Public Class RichTextBox
 
         With sb
 
-            .AppendLine("function setRight() {")
+            .AppendLine("function setRight(frameId) {")
             .AppendLine("var isGecko = navigator.userAgent.toLowerCase().indexOf('gecko') != -1;")
-            .AppendLine("var iframe = (isGecko) ? document.getElementById('frameId') : frames['frameId'];")
+            .AppendLine("var iframe = (isGecko) ? document.getElementById(frameId) : frames[frameId];")
             .AppendLine("var iWin = (isGecko) ? iframe.contentWindow : iframe.window;")
             .AppendLine("var iDoc = (isGecko) ? iframe.contentDocument : iframe.document;")
             .AppendLine("if (!iDoc.designMode) alert('Визуальный режим редактирования не поддерживается Вашим браузером');")
@@ -827,8 +831,8 @@ Public Class RichTextBox
         With Page
             .RegisterRequiresPostBack(Me)
             .ClientScript.RegisterHiddenField(Me.ClientID & "_text", Me.Text)
-            .ClientScript.RegisterOnSubmitStatement(Me.GetType, "__saveText", _
-                "document.getElementById('" & Me.ClientID & "_text').value = document.getElementById('frameId').contentWindow.document.body.innerHTML;")
+            .ClientScript.RegisterOnSubmitStatement(Me.GetType, "__saveText" & Me.ClientID, _
+                "document.getElementById('" & Me.ClientID & "_text').value = document.getElementById('" & Me.ClientID & "_frame').contentWindow.document.body.innerHTML;")
         End With
     End Sub
 

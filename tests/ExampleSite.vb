@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Serves the example site in-process: its Default.aspx and web.config, and an Editor.aspx that
-''' differs only in the control's ID, copied with the built assemblies into a temporary folder
-''' and run by ASP.NET in an application domain of its own.
+''' puts a second editor, with ID Editor, before the example's. They are copied with the built
+''' assemblies into a temporary folder and run by ASP.NET in an application domain of its own.
 ''' </summary>
 Public Class ExampleSite
     Inherits MarshalByRefObject
@@ -25,7 +25,7 @@ Public Class ExampleSite
         File.Copy(Path.Combine(built, "web.config"), Path.Combine(site, "web.config"))
         Dim page As String = File.ReadAllText(Path.Combine(built, "Default.aspx"))
         File.WriteAllText(Path.Combine(site, "Default.aspx"), page)
-        File.WriteAllText(Path.Combine(site, "Editor.aspx"), page.Replace("ID=""RichTextBox1""", "ID=""Editor"""))
+        File.WriteAllText(Path.Combine(site, "Editor.aspx"), page.Replace("<cc1:RichTextBox ID=""RichTextBox1""", "<cc1:RichTextBox ID=""Editor"" runat=""server"" /><cc1:RichTextBox ID=""RichTextBox1"""))
         Return CType(ApplicationHost.CreateApplicationHost(GetType(ExampleSite), "/", site), ExampleSite)
     End Function
 

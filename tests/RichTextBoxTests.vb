@@ -8,16 +8,21 @@ Public Class RichTextBoxTests
         For Each called As Match In calls
             Assert.Contains("function " & called.Groups(1).Value & "(", html)
         Next
-        Assert.Matches("id=""RichTextBox1_framecell""[\s\S]*__writeScript\(\);", html)
+        Assert.Matches("id=""RichTextBox1_framecell""[\s\S]*__writeScript\('RichTextBox1'\);", html)
     End Sub
 
     <Fact>
-    Public Sub FrameScript_FindsCellAndTextByClientID()
+    Public Sub TwoEditors_EachFindsItsCellTextAndFrameByClientID()
         Dim html As String = ExampleSite.Request("Editor.aspx")
-        Assert.Contains("<td id=""Editor_framecell""", html)
-        Assert.Contains("document.getElementById('Editor_framecell').innerHTML", html)
-        Assert.Contains("<input type=""hidden"" name=""Editor_text"" id=""Editor_text""", html)
-        Assert.Contains("iDoc.write(document.getElementById('Editor_text').value)", html)
+        Assert.Contains("document.getElementById(sender + '_framecell').innerHTML", html)
+        Assert.Contains("iDoc.write(document.getElementById(sender + '_text').value)", html)
+        For Each id In {"Editor", "RichTextBox1"}
+            Assert.Contains("<td id=""" & id & "_framecell""", html)
+            Assert.Contains("<input type=""hidden"" name=""" & id & "_text"" id=""" & id & "_text""", html)
+            Assert.Contains("__writeScript('" & id & "');", html)
+            Assert.Equal(11, Regex.Matches(html, "<img onclick=""\w+\(&#39;" & id & "_frame&#39;").Count)
+            Assert.Contains("document.getElementById('" & id & "_text').value = document.getElementById('" & id & "_frame')", html)
+        Next
     End Sub
 
     <Fact>
