@@ -239,11 +239,8 @@ Public Class RichTextBox
         'Left corner cell
         Dim cellCorn1 As New TableCell
         With cellCorn1
-            ' Corner size is fixed at 10 px rather than read from the frame fields. The
-            ' corners line up only while _TopAndBotFrameHeight and _LeftAndRightFrameWidth
-            ' stay 10.
-            .Width = Unit.Pixel(10)
-            .Height = Unit.Pixel(10)
+            .Width = Unit.Pixel(_LeftAndRightFrameWidth)
+            .Height = Unit.Pixel(_TopAndBotFrameHeight)
             .BackColor = Me._FrameColor
         End With
         row2.Cells.Add(cellCorn1)
@@ -263,8 +260,8 @@ Public Class RichTextBox
         'Right corner cell
         Dim cellCorn2 As New TableCell
         With cellCorn2
-            .Width = Unit.Pixel(10)
-            .Height = Unit.Pixel(10)
+            .Width = Unit.Pixel(_LeftAndRightFrameWidth)
+            .Height = Unit.Pixel(_TopAndBotFrameHeight)
             .BackColor = Me._FrameColor
         End With
         row2.Cells.Add(cellCorn2)
@@ -482,7 +479,7 @@ Public Class RichTextBox
             ' The row's height comes from its tallest cell, the 24 px toolbar cell, so this
             ' cell renders at 24 px as well.
             .Height = Unit.Pixel(16)
-            .Width = Unit.Pixel(10)
+            .Width = Unit.Pixel(_LeftAndRightFrameWidth)
             .BackColor = Me._FrameColor
         End With
         row.Cells.Add(cellFrame6)
@@ -530,8 +527,8 @@ Public Class RichTextBox
         'Bottom Left corner cell
         Dim cellCorn3 As New TableCell
         With cellCorn3
-            .Width = Unit.Pixel(10)
-            .Height = Unit.Pixel(10)
+            .Width = Unit.Pixel(_LeftAndRightFrameWidth)
+            .Height = Unit.Pixel(_TopAndBotFrameHeight)
             .BackColor = Me._FrameColor
         End With
         row.Cells.Add(cellCorn3)
@@ -549,8 +546,8 @@ Public Class RichTextBox
         'Bottom Right corner cell
         Dim cellCorn4 As New TableCell
         With cellCorn4
-            .Width = Unit.Pixel(10)
-            .Height = Unit.Pixel(10)
+            .Width = Unit.Pixel(_LeftAndRightFrameWidth)
+            .Height = Unit.Pixel(_TopAndBotFrameHeight)
             .BackColor = Me._FrameColor
         End With
         row.Cells.Add(cellCorn4)
