@@ -225,7 +225,7 @@ Public Class RichTextBox
 
         Dim row2 As TableRow
 
-        Dim row9 As TableRow
+        Dim rowTextBox As TableRow
 
         Dim btnI As System.Web.UI.WebControls.Image
         Dim btniSrc As String
@@ -284,14 +284,14 @@ Public Class RichTextBox
         'END Left Frame cell
 
         'Format Bar Cell
-        Dim cell7 As New TableCell
-        With cell7
+        Dim cellFormatBar As New TableCell
+        With cellFormatBar
             .Height = Unit.Pixel(_FormatButtonLineHeight)
             .HorizontalAlign = HorizontalAlign.Left
         End With
         ' Eleven buttons of 24 px each make the toolbar 264 px wide. A narrower control wraps
         ' the buttons onto more lines.
-        row.Cells.Add(cell7)
+        row.Cells.Add(cellFormatBar)
         'End Format Bar Cell
 
         'Кнопка BOLD
@@ -314,7 +314,7 @@ Public Class RichTextBox
             ' again.
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnBold)
+        cellFormatBar.Controls.Add(btnBold)
         'END "BOLD"
 
 
@@ -329,7 +329,7 @@ Public Class RichTextBox
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnI)
+        cellFormatBar.Controls.Add(btnI)
         'END "Italic"
 
         'Кнопка UnderLine
@@ -343,7 +343,7 @@ Public Class RichTextBox
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnUnderline)
+        cellFormatBar.Controls.Add(btnUnderline)
 
         'END "UnderLine"
 
@@ -360,7 +360,7 @@ Public Class RichTextBox
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnLeft)
+        cellFormatBar.Controls.Add(btnLeft)
         'END "Left"
 
 
@@ -376,7 +376,7 @@ Public Class RichTextBox
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnJustify)
+        cellFormatBar.Controls.Add(btnJustify)
         'END "JUSTIFY"
 
 
@@ -392,7 +392,7 @@ Public Class RichTextBox
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnRight)
+        cellFormatBar.Controls.Add(btnRight)
         'END "Right"
 
 
@@ -409,7 +409,7 @@ Public Class RichTextBox
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnSmile1)
+        cellFormatBar.Controls.Add(btnSmile1)
         'END "Smile1"
 
 
@@ -425,7 +425,7 @@ Public Class RichTextBox
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnSmile2)
+        cellFormatBar.Controls.Add(btnSmile2)
         'END "Smile2"
 
         'Кнопка SMILE3
@@ -440,7 +440,7 @@ Public Class RichTextBox
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnSmile3)
+        cellFormatBar.Controls.Add(btnSmile3)
         'END "Smile3"
 
         'Кнопка SMILE4
@@ -455,7 +455,7 @@ Public Class RichTextBox
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnSmile4)
+        cellFormatBar.Controls.Add(btnSmile4)
         'END "Smile4"
 
         'Кнопка SMILE5
@@ -470,7 +470,7 @@ Public Class RichTextBox
             .Attributes("onmouseover") = "this.style.cursor='" & Me.cursortypeover & "';"
             .Attributes("onmouseout") = "this.style.cursor='" & Me.cursortypeout & "';"
         End With
-        cell7.Controls.Add(btnSmile5)
+        cellFormatBar.Controls.Add(btnSmile5)
         'END "Smile5"
 
         'Right frame cell
@@ -485,8 +485,8 @@ Public Class RichTextBox
         row.Cells.Add(cellFrame6)
         'END Right Frame cell
 
-        row9 = New TableRow
-        tbl2.Rows.Add(row9)
+        rowTextBox = New TableRow
+        tbl2.Rows.Add(rowTextBox)
 
         'Left frame cell 2
         Dim cellFrame7 As New TableCell
@@ -498,18 +498,18 @@ Public Class RichTextBox
             .BackColor = Me._FrameColor
             .Wrap = True
         End With
-        row9.Cells.Add(cellFrame7)
+        rowTextBox.Cells.Add(cellFrame7)
         'END Left Frame cell2
 
-        Dim cell8 As New TableCell
-        With cell8
+        Dim cellTextBox As New TableCell
+        With cellTextBox
             .Height = Unit.Pixel(_TextBoxLineHeight)
             ' The editing script finds this cell by its rendered id, which is the control's
             ' client ID followed by "_framecell". Renaming this ID means changing the script
             ' as well.
             .ID = "framecell"
         End With
-        row9.Cells.Add(cell8)
+        rowTextBox.Cells.Add(cellTextBox)
 
         'Right frame cell
         Dim cellFrame10 As New TableCell
@@ -518,7 +518,7 @@ Public Class RichTextBox
             .Width = Unit.Pixel(_LeftAndRightFrameWidth)
             .BackColor = Me._FrameColor
         End With
-        row9.Cells.Add(cellFrame10)
+        rowTextBox.Cells.Add(cellFrame10)
         'END Right Frame cell
 
         row = New TableRow
